@@ -1,0 +1,88 @@
+Friend Enum CANOpenState As Long
+	COP_k_INITIALIZING = &H0
+	COP_k_DISCONNECTED = &H1
+	COP_k_CONNECTING = &H2
+	COP_k_PREPARING = &H3
+	COP_k_PREPARED = &H4
+	COP_k_OPERATIONAL = &H5
+	''' <summary>
+	''' Out of sequence with the states above, so a check such as &lt;= COP_k_OPERATIONAL leaves
+	''' this state out.
+	''' </summary>
+	COP_k_PREOPERATIONAL = &H7F
+End Enum
+Friend Enum CANCOMMReturnCode As Short
+	R_SDO_TIMEOUT = 10
+	R_EMPTY = 9
+	R_NOT_READY = 8
+	R_INIT = 7
+	R_NOT_INIT = 6
+	R_NO_NODE = 5
+	R_ABORT = 4
+	R_IV = 3
+	R_CAL = 2
+	R_NO = 1
+	''' <summary>
+	''' Codes on both sides of zero are failures, so test against R_OK rather than by sign.
+	''' </summary>
+	R_OK = 0
+	R_ERR = -1
+	R_IFERROR = -2
+	R_INVALID = -3
+	R_BUSY = -5
+	R_INVHNDL = -7
+	R_DISABLED = -8
+	R_NORESP = -27
+	R_INVPARAM = -28
+	R_COMMERR = -30
+	R_VERERR = -32
+	R_NOTFOUND = -34
+	R_INPROCESS = -35
+	R_NOREQUEST = -36
+	R_INUSE = -37
+	R_TIMEOUT = -38
+	R_NONEWDATA = -39
+	R_NOTSENT = -40
+	R_WRONGDIR = -41
+End Enum
+Friend Enum CANOpenError As Long
+	COP_k_OK = &H0
+	COP_k_NO = &H8000000
+	COP_k_NO_SUBINDEX = &H6090011
+	COP_k_READ_WRITE_ONLY = &H6010000
+	COP_k_READ_WRITE_ONLY_READ = &H6010001
+	COP_k_READ_WRITE_ONLY_WRITE = &H6010002
+	COP_k_RANGE_OVERFLOW = &H6090031
+	COP_k_RANGE_UNDERFLOW = &H6090032
+	COP_k_UNKNOWN_DATATYPE = &H6070010
+	COP_k_DATATYPE_LENGTH_TO_HIGH = &H6070012
+	COP_k_DATATYPE_LENGTH_TO_LOW = &H6070013
+	COP_k_NO_MAPPING = &H6040041
+	COP_k_PDO_TOO_LONG = &H6040042
+	COP_k_INVALID_VALUE = &H6040043
+	COP_k_WRONG_TOGGLEBIT = &H5030000
+	COP_k_NO_OBJECT = &H6020000
+	COP_k_LOCAL_ERROR = &H8000021
+	COP_k_SERVICE_ERR = &H8000022
+	COP_k_LOAD_ERR = &H6060000
+	''' <summary>
+	''' Same value as COP_k_LOAD_ERR, so a name read back from a received code cannot tell load
+	''' from save.
+	''' </summary>
+	COP_k_SAVE_ERR = &H6060000
+	COP_k_GEN_INT_ERR = &H6040047
+	COP_k_RES_NOT_AVAIL = &H60A0023
+	COP_k_SERVICE_NOT_EXECUTED = &H8000020
+	''' <summary>
+	''' Shares its value with COP_k_LOCAL_ERROR, as the next member does with COP_k_SERVICE_ERR.
+	''' </summary>
+	COP_k_LOCAL_CONTROL = &H8000021
+	COP_k_PRESENT_DEVICE_STATE = &H8000022
+	COP_k_RANGE_EXCEEDED = &H6090030
+	COP_k_INVALID_SEQ_NUM = &H5040003
+	COP_k_INVALID_BLK_SIZE = &H5040002
+	COP_k_CRC_ERR = &H5040004
+	COP_k_UNKNOWN_SPECIFIER = &H5040001
+	COP_k_OUT_OF_MEMORY = &H5040005
+	COP_k_MAX_SMALLER_MIN = &H6090036
+End Enum
