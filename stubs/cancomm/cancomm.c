@@ -62,9 +62,9 @@ short QD_InitBoard(unsigned short *boardhdl, unsigned short board_type, unsigned
     char line[512];
     objects = 0;
     while (f && fgets(line, sizeof line, f)) {
-        int node, used = 0;
+        int node, used;
         unsigned int index, subindex;
-        if (sscanf(line, "%d %x %x %n", &node, &index, &subindex, &used) < 3 || used == 0)
+        if (sscanf(line, "%d %x %x %n", &node, &index, &subindex, &used) < 3)
             continue;
         struct object *o = add(node, index, subindex);
         if (o == NULL)
