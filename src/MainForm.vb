@@ -101,8 +101,7 @@ Public Class MainForm
     End Sub
 
     Private Sub btnSaveSystem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSaveSystem.Click
-        versionTable.SaveSystemVersionsToFile()
-        lblStatus.Text = "System listing saved to " & versionTable.currentSystemPackageListingFile
+        lblStatus.Text = If(versionTable.SaveSystemVersionsToFile(), "System listing saved to ", "Could not save ") & versionTable.currentSystemPackageListingFile
     End Sub
 
     ''' <summary>
@@ -138,8 +137,11 @@ Public Class MainForm
     ''' <returns>The text that TracAttachFrm shows: the result, Trac's fault or the error.</returns>
     Public Function AttachVersionsToTicket(ByVal ticketNum As UInt16, ByVal description As String) As String
 
-        versionTable.SaveSystemVersionsToFile()
+        Dim saved As Boolean = versionTable.SaveSystemVersionsToFile()
         Dim listing As String = versionTable.currentSystemPackageListingFile
+        If Not saved Then
+            Return "Could not save " & listing
+        End If
         ' The listing path is a Windows path: its file name follows the last backslash.
         Dim attachmentName As String = Mid(listing, InStrRev(listing, "\") + 1)
 

@@ -167,7 +167,8 @@ Public Class QdCan
 
     Public ReadOnly Property Version() As Long
         Get
-            Return Split("$Rev$", ": ")(1)
+            ' The number follows "$Rev:"; the unexpanded keyword gives 0.
+            Return Val(Mid("$Rev$", 6))
         End Get
     End Property
 

@@ -166,12 +166,14 @@ Public Class QDVersionTable
     End Sub
 
     ''' <summary>
-    ''' Saves the system package listings to a file.
+    ''' Saves the system package listings to a file.  Writes errors to the console rather than passing an exception up, so the only indication of failure is in the return value.
     ''' </summary>
+    ''' <returns>Whether the file write was successful.</returns>
     ''' <remarks></remarks>
-    Public Sub SaveSystemVersionsToFile()
+    Public Function SaveSystemVersionsToFile() As Boolean
 
         Dim sw As StreamWriter = Nothing
+        Dim JobFinished As Boolean = False
 
         Try
 
@@ -194,10 +196,12 @@ Public Class QDVersionTable
                     sw.WriteLine(FileLine(r))
                 End If
             Next
+            sw.Close()
+            JobFinished = True
 
         Catch ex As ApplicationExitException
             ' A new ApplicationExitException is thrown so the general handler below does not
-            ' swallow it; any other error only reaches the console.
+            ' swallow it; any other error reaches the console and makes the result False.
             Throw New ApplicationExitException
         Catch ex As Exception
             Console.WriteLine("Error writing package listing to file: " & ex.Message)
@@ -207,7 +211,9 @@ Public Class QDVersionTable
             End If
         End Try
 
-    End Sub
+        Return JobFinished
+
+    End Function
 
     ' Helper function: given a row, returns the row data as a line of text
     Public Shared Function FileLine(ByRef r As DataRow) As String
@@ -289,11 +295,10 @@ Public Class QDVersionTable
                         ' header lines add no item.
                         currentCategory = Replace(Replace(s, "[", ""), "]", "")
                         PlaceOfColon = 0
-                    ElseIf Left(s, 4) = "Node" Then 'lines with "Node X" are "nodes"
-                        ' InStr is 1-based and the search starts at the ninth character, so only a
-                        ' colon there or later splits a "Node" line. A line with none adds no
-                        ' item.
-                        PlaceOfColon = InStr(9, s, ":")
+                    ElseIf Left(s, 5) = "Node " Then 'lines with "Node X" are "nodes"
+                        ' The name "Node X: device" holds a colon itself, so the last colon
+                        ' splits a "Node" line. A line with none adds no item.
+                        PlaceOfColon = InStrRev(s, ":")
                         IsNode = True
                     ElseIf s.First = "*"c Then  'comments
                         PlaceOfColon = 0
@@ -431,9 +436,9 @@ Public Class QDVersionTable
         'See if the item is in this datatable
         rCatching = Nothing
         For Each rv In Rows
-            ' Names match ignoring case, and the first matching row wins. The name is compared as
-            ' passed, while a new row stores it trimmed.
-            If String.Compare(rv(FILE_COLUMN), sFileOrNode, True) = 0 Then
+            ' Names match ignoring case, and the first matching row wins. The name is compared
+            ' trimmed, as a new row stores it.
+            If String.Compare(rv(FILE_COLUMN), CleanString(sFileOrNode), True) = 0 Then
                 rCatching = rv
                 Exit For
             End If

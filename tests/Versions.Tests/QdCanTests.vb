@@ -15,6 +15,7 @@ Public Class QdCanTests
     <Fact>
     Public Sub WrittenValuesReadBack()
         Assert.False(can.IsSimulating)
+        Assert.Equal(0L, can.Version)
         can.WriteSDO(5, &H2000, 1, -123456, TCanType.S32)
         Assert.Equal(Of Object)(-123456, can.ReadSDO(5, &H2000, 1, TCanType.S32))
         can.WriteSDO(5, &H2000, 2, 1.5F, TCanType.F32)
