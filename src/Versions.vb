@@ -435,10 +435,11 @@ Public Class QDVersionTable
 
         'See if the item is in this datatable
         rCatching = Nothing
+        sFileOrNode = CleanString(sFileOrNode)
         For Each rv In Rows
             ' Names match ignoring case, and the first matching row wins. The name is compared
             ' trimmed, as a new row stores it.
-            If String.Compare(rv(FILE_COLUMN), CleanString(sFileOrNode), True) = 0 Then
+            If String.Compare(rv(FILE_COLUMN), sFileOrNode, True) = 0 Then
                 rCatching = rv
                 Exit For
             End If
