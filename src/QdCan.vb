@@ -131,8 +131,7 @@ Public Class QdCan
             ' BrdHandle receives the handle through the ByRef argument and is used by every later
             ' call. This is the first DLL call, so a missing cancomm.dll surfaces here.
             CANCOMM.QD_InitBoard(BrdHandle, 0, 0, 0, 0)
-            ' Baud table 0 and rate 0 are COP_k_BAUD_CIA and COP_k_1000_KB.
-            CANCOMM.QD_InitInterface(BrdHandle, 0, 0)
+            CANCOMM.QD_InitInterface(BrdHandle, COP_k_BAUD_CIA, COP_k_1000_KB)
             Return True
         Catch ex As DllNotFoundException
             Return False
@@ -157,8 +156,8 @@ Public Class QdCan
     ''' it. Both calls must return 0.
     ''' </summary>
     Public Overridable Function TestNode(ByVal NodeID As Integer) As Boolean
-        If CANCOMM.QD_AddNode(BrdHandle, NodeID, 401, 0, 500, 3) = 0 Then
-            If CANCOMM.QD_SearchNode(BrdHandle, NodeID) = 0 Then
+        If CANCOMM.QD_AddNode(BrdHandle, NodeID, 401, 0, 500, 3) = CANCOMMReturnCode.R_OK Then
+            If CANCOMM.QD_SearchNode(BrdHandle, NodeID) = CANCOMMReturnCode.R_OK Then
                 Return True
             End If
         End If
@@ -211,74 +210,74 @@ Public Class QdCan
             Case &H5040000& 'unspecified error occurred
                 sErrorString = "unspecified error occurred"
                 bRetry = True
-            Case &H6070010&
+            Case CANOpenError.COP_k_UNKNOWN_DATATYPE
                 sErrorString = "datatype does not match, length of service parameter does not match"
-            Case &H6070012&
+            Case CANOpenError.COP_k_DATATYPE_LENGTH_TO_HIGH
                 sErrorString = "datatype does not match, length of service parameter too high"
-            Case &H6070013&
+            Case CANOpenError.COP_k_DATATYPE_LENGTH_TO_LOW
                 sErrorString = "datatype does not match, length of service parameter too low"
-            Case &H6090011&
+            Case CANOpenError.COP_k_NO_SUBINDEX
                 sErrorString = "subindex does not exist"
-            Case &H6010000&
+            Case CANOpenError.COP_k_READ_WRITE_ONLY
                 sErrorString = "unsupported access to an object"
-            Case &H6010001&
+            Case CANOpenError.COP_k_READ_WRITE_ONLY_READ
                 sErrorString = "attempt to read a write only object"
-            Case &H6010002&
+            Case CANOpenError.COP_k_READ_WRITE_ONLY_WRITE
                 sErrorString = "attempt to write a read only object"
-            Case &H6090031&
+            Case CANOpenError.COP_k_RANGE_OVERFLOW
                 sErrorString = "value of parameter too high"
-            Case &H6090032&
+            Case CANOpenError.COP_k_RANGE_UNDERFLOW
                 sErrorString = "value of parameter too low"
-            Case &H6040041&
+            Case CANOpenError.COP_k_NO_MAPPING
                 sErrorString = "object cannot be mapped to the appeal"
-            Case &H6040042&
+            Case CANOpenError.COP_k_PDO_TOO_LONG
                 sErrorString = "the number and length of the ojects to be mapped would exceed PDO length"
-            Case &H6040043&
+            Case CANOpenError.COP_k_INVALID_VALUE
                 sErrorString = "general parameter incompatibility error"
-            Case &H6020000&
+            Case CANOpenError.COP_k_NO_OBJECT
                 sErrorString = "object does not exist in object directory"
                 bRetry = True
-            Case &H6060000&
+            Case CANOpenError.COP_k_LOAD_ERR
                 If bRead Then
                     sErrorString = "load failed due to hardware error"
                 Else
                     sErrorString = "save failed due to hardware error"
                 End If
                 bRetry = True
-            Case &H6040047&
+            Case CANOpenError.COP_k_GEN_INT_ERR
                 sErrorString = "general interrupt error"
                 bRetry = True
-            Case &H60A0023&
+            Case CANOpenError.COP_k_RES_NOT_AVAIL
                 sErrorString = "resource not available"
                 bRetry = True
-            Case &H6090030&
+            Case CANOpenError.COP_k_RANGE_EXCEEDED
                 sErrorString = "value range of parameter exceeded"
                 bRetry = True
-            Case &H5040003&
+            Case CANOpenError.COP_k_INVALID_SEQ_NUM
                 sErrorString = "invalid sequence number"
                 bRetry = True
-            Case &H5040002&
+            Case CANOpenError.COP_k_INVALID_BLK_SIZE
                 sErrorString = "invalid block size"
                 bRetry = True
-            Case &H5040004&
+            Case CANOpenError.COP_k_CRC_ERR
                 sErrorString = "CRC checksum error"
                 bRetry = True
-            Case &H5040001&
+            Case CANOpenError.COP_k_UNKNOWN_SPECIFIER
                 sErrorString = "client/server command specifier not valid or unknown"
                 bRetry = True
-            Case &H5040005&
+            Case CANOpenError.COP_k_OUT_OF_MEMORY
                 sErrorString = "out of memory"
                 bRetry = True
-            Case &H8000020&
+            Case CANOpenError.COP_k_SERVICE_NOT_EXECUTED
                 sErrorString = "data cannot be transferred or stored to the application"
                 bRetry = True
-            Case &H8000021&
+            Case CANOpenError.COP_k_LOCAL_CONTROL
                 sErrorString = "data cannot be transferred of stored to the application because of local control"
                 bRetry = True
-            Case &H8000022&
+            Case CANOpenError.COP_k_PRESENT_DEVICE_STATE
                 sErrorString = "data cannot be transferred or stored to the application because of the present device state"
                 bRetry = True
-            Case &H8000000&
+            Case CANOpenError.COP_k_NO
                 sErrorString = "CAN Open internal error"
             ' Any unlisted code is shown in hex and retried; for example, 134217759 gives "error
             ' 0x800001F".
@@ -418,7 +417,7 @@ Public Class QdCan
                 ' while irc alone decides whether to retry.
                 Buffer.BlockCopy(aSdoConfirm, 0, aSdoErr, 0, Marshal.SizeOf(aSdoErr(0)))
                 If MyDoEventsMethod IsNot Nothing Then MyDoEventsMethod.Invoke()
-                If irc <> 0 Then
+                If irc <> CANCOMMReturnCode.R_OK Then
                     Dim retry As String = ""
                     ' Must run before the message is built, because the later ErrorString call
                     ' with the abort code overwrites bRetry.
@@ -504,7 +503,7 @@ Public Class QdCan
             aRxLen = (CANCOMM.QD_ReadSDO(BrdHandle, nodeID, CC_SDO_Num, sdIndex, sdSubIndex, aDataLen, byteArray, aSdoConfirm))
             Buffer.BlockCopy(aSdoConfirm, 0, aSdoErr, 0, Marshal.SizeOf(aSdoErr(0)))
             If MyDoEventsMethod IsNot Nothing Then MyDoEventsMethod.Invoke()
-            If aRxLen <> 0 Then
+            If aRxLen <> CANCOMMReturnCode.R_OK Then
                 Dim retry As String = ""
                 ErrorString(aRxLen)
                 If bRetry Then
