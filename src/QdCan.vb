@@ -13,7 +13,6 @@ Imports System.Runtime.CompilerServices
 ''' <remarks>This class is a singleton,
 ''' and once it is instantiated, it can never be destructed</remarks>
 Public Class QdCan
-    Dim i As Integer
     ''' <summary>
     ''' Set by ErrorString as a side effect. WriteSDO and ReadSDO read it right after calling
     ''' ErrorString with the DLL return code.
@@ -407,7 +406,6 @@ Public Class QdCan
 
         'send command
         If aTxLen > 0 Then
-            Dim tempTx As New VariantWrapper(byteArray)
             Dim n As Integer = 1
             ' The loop ends early by setting n to numAttempts; Next then steps past the bound.
             For n = 1 To numAttempts
@@ -425,7 +423,7 @@ Public Class QdCan
                     If bRetry Then
                         If n < numAttempts Then
                             retry = " - retrying..."
-                            Wait(CType(1.0, Double))
+                            Wait(1.0)
                         Else
                             retry = " - giving up!"
                         End If
@@ -509,7 +507,7 @@ Public Class QdCan
                 If bRetry Then
                     If i < numAttempts Then
                         retry = " - retrying..."
-                        Wait(CType(1.0, Double))
+                        Wait(1.0)
                     Else
                         retry = " - giving up!"
                     End If
