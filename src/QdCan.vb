@@ -483,7 +483,7 @@ Public Class QdCan
     Public Overridable Function ReadSDO(ByVal nodeID As Long, ByVal sdIndex As Long, ByVal sdSubIndex As Long, ByVal valType As TCanType) As Object
         Dim byteArray(0 To 255) As Byte
         Dim aDataLen As Integer
-        Dim aRxLen As Integer
+        Dim irc As Integer
         Dim returnVal As Object
         Dim sError As String
         Dim i As Integer
@@ -496,14 +496,13 @@ Public Class QdCan
 
         For i = 1 To numAttempts
             If MyDoEventsMethod IsNot Nothing Then MyDoEventsMethod.Invoke()
-            ' aRxLen holds the DLL return code, not a length; the received byte count comes back
-            ' through aDataLen.
-            aRxLen = (CANCOMM.QD_ReadSDO(BrdHandle, nodeID, CC_SDO_Num, sdIndex, sdSubIndex, aDataLen, byteArray, aSdoConfirm))
+            ' The received byte count comes back through aDataLen.
+            irc = CANCOMM.QD_ReadSDO(BrdHandle, nodeID, CC_SDO_Num, sdIndex, sdSubIndex, aDataLen, byteArray, aSdoConfirm)
             Buffer.BlockCopy(aSdoConfirm, 0, aSdoErr, 0, Marshal.SizeOf(aSdoErr(0)))
             If MyDoEventsMethod IsNot Nothing Then MyDoEventsMethod.Invoke()
-            If aRxLen <> CANCOMMReturnCode.R_OK Then
+            If irc <> CANCOMMReturnCode.R_OK Then
                 Dim retry As String = ""
-                ErrorString(aRxLen)
+                ErrorString(irc)
                 If bRetry Then
                     If i < numAttempts Then
                         retry = " - retrying..."

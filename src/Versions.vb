@@ -510,38 +510,38 @@ Public Class QDVersionTable
     ''' <remarks></remarks>
     Private Sub ClearItemsThatAreNotPresentInSystemOrComparison(ByVal ClearSystem As Boolean)
 
-        ' sString is the other listing's version column. A row that the other listing marks as not
-        ' present would hold nothing after clearing, so it is deleted. Every other row keeps the
-        ' other listing and has this listing's version and hash reset to NOT_PRESENT_STRING.
-        Dim sString As String
+        ' vStringToCheck is the other listing's version column. A row that the other listing marks
+        ' as not present would hold nothing after clearing, so it is deleted. Every other row keeps
+        ' the other listing and has this listing's version and hash reset to NOT_PRESENT_STRING.
+        Dim vStringToCheck As String
         Dim vStringToClear As String
         Dim hStringToClear As String
 
         If (ClearSystem) Then
-            sString = COMPARISON_REV_COLUMN
+            vStringToCheck = COMPARISON_REV_COLUMN
             vStringToClear = SYSTEM_REV_COLUMN
             hStringToClear = SYSTEM_HASH_COLUMN
         Else
-            sString = SYSTEM_REV_COLUMN
+            vStringToCheck = SYSTEM_REV_COLUMN
             vStringToClear = COMPARISON_REV_COLUMN
             hStringToClear = COMPARISON_HASH_COLUMN
         End If
 
-        Dim diw As Integer = 0
+        Dim rowIndex As Integer = 0
         ' Rows stay in the Added state unless AcceptChanges has run, so Delete removes the row at
-        ' once and the next row slides into index diw. That is why diw only advances when a row is
-        ' kept.
-        While diw < Rows.Count
+        ' once and the next row slides into index rowIndex. That is why rowIndex only advances when a
+        ' row is kept.
+        While rowIndex < Rows.Count
             Try
-                If Rows.Item(diw).Item(sString) = NOT_PRESENT_STRING Then
-                    Rows.Item(diw).Delete()
+                If Rows.Item(rowIndex).Item(vStringToCheck) = NOT_PRESENT_STRING Then
+                    Rows.Item(rowIndex).Delete()
                 Else
-                    Rows.Item(diw).Item(vStringToClear) = NOT_PRESENT_STRING
-                    Rows.Item(diw).Item(hStringToClear) = NOT_PRESENT_STRING
-                    diw += 1
+                    Rows.Item(rowIndex).Item(vStringToClear) = NOT_PRESENT_STRING
+                    Rows.Item(rowIndex).Item(hStringToClear) = NOT_PRESENT_STRING
+                    rowIndex += 1
                 End If
             Catch ex As InvalidCastException
-                diw += 1
+                rowIndex += 1
             End Try
         End While
 
