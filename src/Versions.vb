@@ -463,7 +463,7 @@ Public Class QDVersionTable
             r = NewRow()
 
             'Fill the row
-            r(FILE_COLUMN) = CleanString(sFileOrNode)
+            r(FILE_COLUMN) = sFileOrNode
             r(vStringToUpdate) = Version
             r(hStringToUpdate) = Hash
             ' The other listing's columns get NOT_PRESENT_STRING. Clearing and RunComparison rely
