@@ -65,7 +65,6 @@ Public Class MainForm
             Else
                 For id As Integer = 1 To 32
                     Try
-                        can.AddNode(id)
                         Dim name As String = can.ReadSDO(id, &H1008, 0, TCanType.STR)
                         Dim version As String = can.ReadSDO(id, &H100A, 0, TCanType.STR)
                         versionTable.AddOrUpdateItem("Node " & id & ": " & name, version, QDVersionTable.NO_HASH_STRING, True)
